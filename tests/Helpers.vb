@@ -1,5 +1,8 @@
 Imports System.IO
 
+' The display tests share the user32 stand-in's file setting and the working folder.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Module Helpers
     ''' <summary>The repository's root folder, found above the test assembly.</summary>
     Public ReadOnly Property Root As String
@@ -11,6 +14,19 @@ Public Module Helpers
             Return dir.FullName
         End Get
     End Property
+
+    ''' <summary>Points the user32 stand-in at a new displays file holding these lines; returns its path.</summary>
+    Public Function UseDisplays(ParamArray lines As String()) As String
+        Dim file = Path.Combine(NewFolder(), "displays.txt")
+        IO.File.WriteAllLines(file, lines)
+        Environment.SetEnvironmentVariable("USER32_DISPLAYS", file)
+        Return file
+    End Function
+
+    ''' <summary>The stand-in's sample: two attached 1280x1024 displays side by side, the first primary, and a detached one.</summary>
+    Public Function UseSampleDisplays() As String
+        Return UseDisplays(File.ReadAllLines(Path.Combine(Root, "stubs/user32/displays.txt")))
+    End Function
 
     Public Function NewFolder() As String
         Dim dir = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
