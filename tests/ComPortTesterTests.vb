@@ -1,6 +1,3 @@
-Imports System.IO.Ports
-Imports System.Reflection
-
 Public Class ComPortTesterTests
     Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 

@@ -1,6 +1,3 @@
-Imports System.Drawing
-Imports Display_Settings
-
 Public Class DisplaySettingsTests
     <Fact>
     Public Sub InitializeDisplays_SkipsMirrorsAndVirtualDisplays_AndListsTheSelectedDisplaysModes()
@@ -54,8 +51,8 @@ Public Class DisplaySettingsTests
         Assert.Equal("1024 by 768 pixles", label.Text)
         Assert.False(attached.Checked)
         Assert.False(primary.Enabled)
-        Assert.True(DirectCast(panel.Controls(2), ctrlDisp).Selected)
-        Assert.False(DirectCast(panel.Controls(0), ctrlDisp).Selected)
+        Assert.True(DirectCast(panel.Controls(2), Display_Settings.ctrlDisp).Selected)
+        Assert.False(DirectCast(panel.Controls(0), Display_Settings.ctrlDisp).Selected)
 
         combo.SelectedIndex = 1
         Assert.True(attached.Checked)
@@ -74,7 +71,7 @@ Public Class DisplaySettingsTests
         ds.Displays(1).Size = New Size(1024, 768)
         ds.Displays(2).Attached = True
 
-        Assert.Equal(WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL, ds.UpdateSettings())
+        Assert.Equal(Display_Settings.WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL, ds.UpdateSettings())
 
         ds.InitializeDisplays()
         Assert.Equal(New Size(1024, 768), ds.Displays(1).Size)

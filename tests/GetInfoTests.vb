@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class GetInfoTests
     ''' <summary>
     ''' Runs getInfo.exe as the program runs, with this test's own wmic answers on the PATH and the

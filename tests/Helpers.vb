@@ -1,5 +1,3 @@
-Imports System.IO
-
 ' The display tests share the user32 stand-in's file setting and the working folder.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

@@ -13,7 +13,7 @@ sleep 1
 out=$(mktemp)
 DISPLAY=$display LD_PRELOAD=$root/stubs/serial/modemlines.so LD_LIBRARY_PATH=$root/stubs/user32 MONO_IOMAP=all \
     mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
-    tests/bin/Debug/net48/Tests.dll -noshadow | tee "$out"
+    tests/bin/Debug/net48/Tests.exe -noshadow | tee "$out"
 kill $xvfb
 summary=$(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$out")
 rm -f "$out"

@@ -90,7 +90,8 @@ Public Class frmSetPrimary
         End Try
 
         If Not isError Then
-            'Save the XML File...
+            'Save the XML File, creating its folder first...
+            Directory.CreateDirectory(Path.GetDirectoryName(sSettingPath))
             Dim myFileStream As FileStream = New FileStream(sSettingPath, FileMode.Create)
             If Not mySerializer Is Nothing And Not myFileStream Is Nothing Then
                 ' Disposing the writer also closes the file stream.

@@ -8,8 +8,8 @@ Module modMain
     ''' </summary>
     Public WithEvents globDisplayControl As New Display_Settings.Display_Settings
     ''' <summary>
-    ''' Only the path is built here; this module neither creates the folder nor checks that the file
-    ''' exists.
+    ''' Only the path is built here; frmSetPrimary's BuildLayout creates the folder when it saves, and
+    ''' the readers check that the file exists.
     ''' </summary>
     Public sSettingPath As String = (Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\ObraVia\MonitorLayout.xml")
 

@@ -51,6 +51,7 @@ Public Class Display
     Public Property AdapterName As String
     Public Property MonitorName As String
 
+    <Xml.Serialization.XmlIgnore>
     Public ReadOnly Property Modes As Mode()
         Get
             Return Me.m_Modes.ToArray

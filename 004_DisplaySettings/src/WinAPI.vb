@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>The Win32 display API (user32.dll) as the Display_Settings classes call it.</summary>
 Public Class WinAPI
 

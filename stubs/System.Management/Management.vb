@@ -3,7 +3,6 @@
 ' assembly answers "Select * From Win32_NetworkAdapter" from this machine's /sys/class/net: one
 ' object per network interface, with MACAddress as WMI gives it ("52:54:00:12:34:56", Nothing for an
 ' interface without a hardware address such as the loopback) and Description.
-Imports System.IO
 
 Namespace System.Management
 
