@@ -13,8 +13,8 @@ export PATH="$root/stubs/bin:$PATH" LD_LIBRARY_PATH="$root/stubs/user32" MONO_IO
 case "$1" in
 ComPortTester)
     ports=$("$root/stubs/serial/loopback.sh" COM1 COM3)
-    LD_PRELOAD="$root/stubs/serial/modemlines.so" xvfb-run -a mono "$root/001_ComPortTester/src/$bin/ComPortTester.exe"
-    kill $ports ;;
+    trap 'kill $ports' EXIT INT TERM
+    LD_PRELOAD="$root/stubs/serial/modemlines.so" xvfb-run -a mono "$root/001_ComPortTester/src/$bin/ComPortTester.exe" ;;
 getInfo)
     python3 "$root/stubs/licenseserver/server.py" 18080 licence.log & server=$!
     sleep 1
