@@ -50,7 +50,7 @@ Public Class GetInfoTests
         Dim output = RunGetInfo("PCI Bridge\nBlackmagic DeckLink Quad 2", requests)
 
         Dim expected = MachineMACs().Select(Function(mac) "POST" & vbTab & "http://license.vendor.example/update_system_info.php" & vbTab &
-            "id=" & mac & "&mb_version= Board_Co_\n Z_390 Core i7 _ 3_6GHz Quadro _P4000__SDI-QUAD2&os_version= Windows 10_ Pro")
+            "id=" & mac & "&mb_version= Board_Co_\n Z_390 Core i7 _ 3_6GHz Quadro _P4000__SDI-QUAD2&os_version= Windows 10_ Pro" & vbTab & "403 Forbidden")
         Assert.NotEmpty(expected)
         Assert.Equal(expected.OrderBy(Function(s) s), requests.OrderBy(Function(s) s))
         Assert.Equal(requests.Length, (output.Length - output.Replace("request.GetResponse() Exception", "").Length) \ "request.GetResponse() Exception".Length)
