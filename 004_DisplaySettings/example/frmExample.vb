@@ -7,7 +7,7 @@ Public Class frmExample
     Inherits Form
 
     Private components As New System.ComponentModel.Container
-    Private WithEvents Display_Settings1 As New Display_Settings.Display_Settings(components)
+    Private Display_Settings1 As New Display_Settings.Display_Settings(components)
     Private pnlDisplays As New Panel With {.Location = New Point(12, 12), .Size = New Size(460, 160), .BorderStyle = BorderStyle.FixedSingle}
     Private cboDisplay As New ComboBox With {.Location = New Point(12, 184), .Width = 460}
     Private trkSize As New TrackBar With {.Location = New Point(12, 214), .Width = 300}
