@@ -99,8 +99,9 @@ Public Class DisplayLayoutLoaderTests
     End Sub
 
     <Fact>
-    Public Sub SetPrimary_MovesThisScreensDisplayToTheOriginAsPrimary()
-        Helpers.UseSampleDisplays()
+    Public Sub SetPrimary_MovesThisScreensDisplayToTheOriginAsPrimary_AndTheOthersIntoARow()
+        Dim displaysFile = Helpers.UseSampleDisplays()
+        IO.File.WriteAllText(displaysFile, IO.File.ReadAllText(displaysFile).Replace("|0|2560|0|", "|1|2560|0|"))
 
         Dim output = ChildProcess.RunChild("DisplayLayoutLoaderTests.Click SetPrimary 1", Helpers.NewFolder())
 
@@ -109,6 +110,20 @@ Public Class DisplayLayoutLoaderTests
         Assert.True(displays(1).Primary)
         Assert.Equal(New Point(0, 0), displays(1).Location)
         Assert.Equal(New Point(1280, 0), displays(0).Location)
+        Assert.Equal(New Point(2560, 0), displays(2).Location)
+    End Sub
+
+    <Fact>
+    Public Sub MoreOptions_OpensTheMenuAtTheLabel_OnTheScreensOwnDisplay()
+        Using form As New DisplayLayoutLoader.frmSetPrimary With {.StartPosition = FormStartPosition.Manual, .Location = New Point(1280, 0), .Size = New Size(1280, 1024)}
+            form.Show()
+            Dim label = DirectCast(Member(form, "lblAdvanced"), Label)
+            form.GetType().GetMethod("lblAdvanced_MouseUp", Flags).Invoke(form, {label, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+
+            Dim menu = DirectCast(Member(form, "cntxmnuAdvanced"), ContextMenuStrip)
+            Assert.Equal(form.PointToScreen(label.Location), menu.Bounds.Location)
+            menu.Close()
+        End Using
     End Sub
 
     <Fact>

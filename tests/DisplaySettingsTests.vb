@@ -74,10 +74,31 @@ Public Class DisplaySettingsTests
         Assert.Equal(Display_Settings.WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL, ds.UpdateSettings())
 
         ds.InitializeDisplays()
+        Assert.Equal(0, ds.PrimaryDisplayID)
         Assert.Equal(New Size(1024, 768), ds.Displays(1).Size)
         Assert.True(ds.Displays(2).Attached)
         Assert.Equal(New Point(2304, 0), ds.Displays(2).Location)
         Assert.Contains("\\.\DISPLAY3|Stand-in Graphics Adapter|Stand-in Monitor C|1|2304|0|1024|768|32|60|", IO.File.ReadAllText(file))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateSettings_FindsTheOldPrimaryPastASkippedDevice_AndReportsAChangeThatFailed()
+        Helpers.UseDisplays(
+            "\\.\DISPLAY0|Mirror|Mirror Monitor|8|0|0|800|600|32|60|800x600x32@60",
+            "\\.\DISPLAY1|Adapter A|Monitor A|1|1280|0|1280|1024|32|60|1280x1024x32@60",
+            "\\.\DISPLAY2|Adapter B|Monitor B|5|0|0|1280|1024|32|60|1280x1024x32@60")
+        Dim ds As New Display_Settings.Display_Settings
+        ds.Displays(0).m_Primary = True
+        ds.Displays(0).m_Location = New Point(0, 0)
+        ds.Displays(1).m_Primary = False
+        ds.Displays(1).m_Location = New Point(1280, 0)
+        ds.Displays(1).m_Size = New Size(1024, 768)
+
+        Assert.Equal(Display_Settings.WinAPI.DisplaySetting_Results.DISP_CHANGE_BADMODE, ds.UpdateSettings())
+
+        Assert.Equal(0, ds.PrimaryDisplayID)
+        Assert.Equal(New Point(1280, 0), ds.Displays(1).Location)
+        Assert.Equal(New Size(1280, 1024), ds.Displays(1).Size)
     End Sub
 
     <Fact>

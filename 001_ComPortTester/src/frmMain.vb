@@ -76,7 +76,8 @@ Public Class frmMain
             CompileResults()
 
         Catch ex As Exception
-
+            ' A port that cannot be opened still shows in the results, as not passed.
+            CompileResults()
         End Try
 
 

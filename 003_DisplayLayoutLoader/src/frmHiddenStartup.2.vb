@@ -118,11 +118,13 @@ Public Class frmHiddenStartup
         xmlSerial = New System.Xml.Serialization.XmlSerializer(globDisplayControl.Displays.GetType())
 
         Try
-            Dim sw As New IO.StreamReader(sSettingPath)
-            Dim disps() As Display = DirectCast(xmlSerial.Deserialize(sw), Display())
-            sw.Dispose()
+            Dim disps() As Display
+            Using sw As New IO.StreamReader(sSettingPath)
+                disps = DirectCast(xmlSerial.Deserialize(sw), Display())
+                sw.Dispose()
+            End Using
             GC.Collect()
-            globDisplayControl.UpdateSettings(disps)
+            eResult = globDisplayControl.UpdateSettings(disps)
 
             disps = Nothing
 

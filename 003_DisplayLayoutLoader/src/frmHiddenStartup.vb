@@ -122,11 +122,12 @@ Public Class frmHiddenStartup
         Dim sDisplay() As Display_Settings.Display
 
         Try
-            Dim srMonitor As New System.IO.StreamReader(sSettingPath)
-            sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
+            Using srMonitor As New System.IO.StreamReader(sSettingPath)
+                sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
 
-            srMonitor.Close()
-            srMonitor.Dispose()
+                srMonitor.Close()
+                srMonitor.Dispose()
+            End Using
             GC.Collect()
 
             Dim sRet As Display_Settings.WinAPI.DisplaySetting_Results

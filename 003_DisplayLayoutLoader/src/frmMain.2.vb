@@ -182,7 +182,7 @@ Public Class frmMain
         lstStatus.Width = Me.Width
     End Sub
 
-    Private Sub frmMain_ResizeEnd(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ResizeEnd
+    Private Sub frmMain_ResizeEnd(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         ' Minimizing hides the window. Double-clicking the tray icon brings it back.
         If Me.WindowState = FormWindowState.Minimized Then
             Me.Hide()

@@ -66,11 +66,12 @@ Public Class frmMain
         Dim sDisplay() As Display_Settings.Display
 
         Try
-            Dim srMonitor As New System.IO.StreamReader(sXMLPath)
-            sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
+            Using srMonitor As New System.IO.StreamReader(sXMLPath)
+                sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
 
-            srMonitor.Close()
-            srMonitor.Dispose()
+                srMonitor.Close()
+                srMonitor.Dispose()
+            End Using
         Catch ex As Exception
             lst("De-Serialization of Class: " & ex.Message)
             Return False
@@ -151,11 +152,12 @@ Public Class frmMain
         Dim sDisplay() As Display_Settings.Display
 
         Try
-            Dim srMonitor As New System.IO.StreamReader(sXMLPath)
-            sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
+            Using srMonitor As New System.IO.StreamReader(sXMLPath)
+                sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
 
-            srMonitor.Close()
-            srMonitor.Dispose()
+                srMonitor.Close()
+                srMonitor.Dispose()
+            End Using
 
             Dim sRet As Display_Settings.WinAPI.DisplaySetting_Results
 
@@ -231,7 +233,7 @@ Public Class frmMain
         lstStatus.Width = Me.Width
     End Sub
 
-    Private Sub frmMain_ResizeEnd(sender As Object, e As EventArgs) Handles MyBase.ResizeEnd
+    Private Sub frmMain_ResizeEnd(sender As Object, e As EventArgs) Handles MyBase.Resize
         ' Minimizing hides the window. The tray icon's double-click brings it back.
         If Me.WindowState = FormWindowState.Minimized Then
             Me.Hide()

@@ -229,7 +229,7 @@ Public Class frmSetPrimary
     ''' Releasing any mouse button opens the menu, not only the right one.
     ''' </summary>
     Private Sub lblAdvanced_MouseUp(sender As Object, e As MouseEventArgs) Handles lblAdvanced.MouseUp
-        Me.cntxmnuAdvanced.Show(Me.lblAdvanced.Location)
+        Me.cntxmnuAdvanced.Show(Me, Me.lblAdvanced.Location)
     End Sub
 
 

@@ -31,6 +31,8 @@ Public Class frmSetPrimary
             lblAdvanced.Enabled = False
             btnRunLaunchpad.Enabled = False
 
+            ' The other attached displays follow the new primary in a row, from this form's width on.
+            Dim iNextX As Integer = Me.Width
             For i As Integer = 0 To globConnectedDisplays.Length - 1
                 ' Device names are matched trimmed and case-insensitive.
                 If globConnectedDisplays(i).DeviceName.Trim().ToUpper() = Me._myDeviceName.Trim().ToUpper() Then
@@ -41,8 +43,9 @@ Public Class frmSetPrimary
                     frmHiddenStartup.Add2List("Set display, " + Me._myDeviceName.ToString() + " to Primary TRUE")
                     globConnectedDisplays(i).m_Primary = True
                 Else
-                    frmHiddenStartup.Add2List("Set display, " + i.ToString() + " to loc(Width,0)")
-                    globConnectedDisplays(i).m_Location = New Point((Me.Width), 0)
+                    frmHiddenStartup.Add2List("Set display, " + i.ToString() + " to loc(" + iNextX.ToString() + ",0)")
+                    globConnectedDisplays(i).m_Location = New Point(iNextX, 0)
+                    If globConnectedDisplays(i).Attached Then iNextX += globConnectedDisplays(i).Size.Width
                     frmHiddenStartup.Add2List("Set display, " + i.ToString() + " to Primary FALSE")
                     globConnectedDisplays(i).m_Primary = False
                 End If
@@ -194,8 +197,8 @@ Public Class frmSetPrimary
     End Sub
 
     Private Sub lblAdvanced_MouseUp(sender As Object, e As MouseEventArgs) Handles lblAdvanced.MouseUp
-        ' Any mouse button release opens the menu, not only a right-click.
-        cntxmnuAdvanced.Show(lblAdvanced.Location)
+        ' Any mouse button release opens the menu, not only a right-click, at the label's place.
+        cntxmnuAdvanced.Show(Me, lblAdvanced.Location)
     End Sub
 
     Private Sub mnuExit_Click(sender As Object, e As EventArgs) Handles mnuExit.Click

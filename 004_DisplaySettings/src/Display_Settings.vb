@@ -66,7 +66,8 @@ Public Class Display_Settings
                 Me.ctrl_Panel.Controls.Clear()
 
                 For i = 0 To Me.m_Displays.Length - 1
-                    RemoveHandler Me.ctrl_Displays(i).Click, AddressOf ctrl_DisplaySelect_SelectedIndexChanged
+                    RemoveHandler Me.ctrl_Displays(i).Click, AddressOf ctrl_Panel_Clicked
+                    Me.ctrl_Displays(i).Dispose()
                 Next
 
                 Me.ctrl_Displays.Clear()
@@ -738,9 +739,13 @@ Public Class Display_Settings
 
         ' PrimaryDisplayID is a position in m_Displays, which leaves out skipped devices.
         ' PrimaryDisplayRegistryID counts every device the system enumerates, skipped ones
-        ' included.
-        If Not Me.PrimaryDisplayID = Me.PrimaryDisplayRegistryID Then
-            Me.SetPrimaryDisplay(Me.m_Displays(Me.PrimaryDisplayRegistryID).DeviceName, Me.m_Displays(Me.PrimaryDisplayID).DeviceName)
+        ' included, so the old primary's name is read from the system at that position.
+        Dim lResult As WinAPI.DisplaySetting_Results = WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL
+        Dim lOldPrimary As New WinAPI.DISPLAY_DEVICE
+        lOldPrimary.cb = Runtime.InteropServices.Marshal.SizeOf(lOldPrimary)
+        WinAPI.EnumDisplayDevices(Nothing, Me.PrimaryDisplayRegistryID, lOldPrimary, Nothing)
+        If Not lOldPrimary.DeviceName = Me.m_Displays(Me.PrimaryDisplayID).DeviceName Then
+            Me.SetPrimaryDisplay(lOldPrimary.DeviceName, Me.m_Displays(Me.PrimaryDisplayID).DeviceName)
         End If
 
 
@@ -764,6 +769,7 @@ Public Class Display_Settings
                 DispMode.dmPosition.y = 0
 
                 Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Disp.DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_UPDATEREGISTRY Or WinAPI.DeviceFlags.CDS_NORESET, 0)
+                If Not result = 0 Then lResult = CType(result, WinAPI.DisplaySetting_Results)
                 RaiseEvent DebugMSG(" -UpdateSettings \ NotAttached \ Device= " & Disp.DeviceName.ToString & " " & CType(result, WinAPI.DisplaySetting_Results).ToString)
             Else
                 Dim DispMode As New WinAPI.DEVMODE
@@ -780,7 +786,9 @@ Public Class Display_Settings
                 DispMode.dmBitsPerPel = CType(Disp.BitsPerPixel, UInt32)
                 DispMode.dmDisplayFrequency = CType(Disp.Frequency, UInt32)
 
-                Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Disp.DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_NORESET Or WinAPI.DeviceFlags.CDS_UPDATEREGISTRY Or WinAPI.DeviceFlags.CDS_SET_PRIMARY, 0)
+                ' Only the display flagged primary is staged with CDS_SET_PRIMARY.
+                Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Disp.DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_NORESET Or WinAPI.DeviceFlags.CDS_UPDATEREGISTRY Or If(Disp.Primary, WinAPI.DeviceFlags.CDS_SET_PRIMARY, 0), 0)
+                If Not result = 0 Then lResult = CType(result, WinAPI.DisplaySetting_Results)
                 RaiseEvent DebugMSG(" -UpdateSettings \ Attached \ Device= " & Disp.DeviceName & " " & CType(result, WinAPI.DisplaySetting_Results).ToString)
             End If
         Next
@@ -803,16 +811,18 @@ Public Class Display_Settings
             DispMode.dmFormName = New [String](New [Char](31) {})
             DispMode.dmSize = CType(Runtime.InteropServices.Marshal.SizeOf(DispMode), Short)
 
-            Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Me.m_Displays(i).DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_UPDATEREGISTRY, 0)
+            Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Displays(i).DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_UPDATEREGISTRY, 0)
+            If Not result = 0 Then lResult = CType(result, WinAPI.DisplaySetting_Results)
 
             Dim outmsg As String = CType(result, WinAPI.DisplaySetting_Results).ToString & vbNewLine
             WinAPI.OutputDebugString(outmsg)
-            RaiseEvent DebugMSG(" -UpdateSettings \ Other \ Device= " & Me.m_Displays(i).DeviceName.ToString & " " & CType(result, WinAPI.DisplaySetting_Results).ToString)
+            RaiseEvent DebugMSG(" -UpdateSettings \ Other \ Device= " & Displays(i).DeviceName.ToString & " " & CType(result, WinAPI.DisplaySetting_Results).ToString)
         Next
 
         ' Enumerates again so the arrays reflect what Windows applied. The selection goes back to
-        ' 0.
+        ' 0. The last call that failed gives the result.
         Me.InitializeDisplays()
+        Return lResult
     End Function
 
     Public Sub SetPrimaryDisplay(ByVal OldPrimary As String, ByVal NewPrimary As String)

@@ -5,7 +5,8 @@
      device name|adapter|monitor|state flags|x|y|width|height|bits per pixel|Hz|modes
    with state flags as in DISPLAY_DEVICE (1 attached to the desktop, 4 primary, 8 mirroring driver)
    and modes as WIDTHxHEIGHTxBPP@HZ separated by spaces. ChangeDisplaySettingsExA stages the fields
-   that dmFields names; a call without CDS_NORESET applies what is staged and writes the file. */
+   that dmFields names; a call without CDS_NORESET applies what is staged and writes the file. The
+   attached display that CDS_SET_PRIMARY last named then becomes primary. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -33,7 +34,7 @@ typedef struct {
 enum { ATTACHED = 1, PRIMARY = 4 };
 enum { DM_POSITION = 0x20, DM_BITSPERPEL = 0x40000, DM_PELSWIDTH = 0x80000, DM_PELSHEIGHT = 0x100000,
        DM_DISPLAYFREQUENCY = 0x400000 };
-enum { CDS_NORESET = 0x10000000 };
+enum { CDS_SET_PRIMARY = 0x10, CDS_NORESET = 0x10000000 };
 enum { SUCCESSFUL = 0, BADMODE = -2, BADPARAM = -5 };
 
 #define MAX_DISPLAYS 16
@@ -53,6 +54,7 @@ static int ndisplays;
 /* Changes staged by CDS_NORESET calls, by device name, until a call applies them. */
 static struct { char name[32]; unsigned fields; int x, y; mode m; } staged[MAX_DISPLAYS];
 static int nstaged;
+static char primary[32];
 
 static const char *path(void) { return getenv("USER32_DISPLAYS") ? getenv("USER32_DISPLAYS") : "displays.txt"; }
 
@@ -205,16 +207,18 @@ int ChangeDisplaySettingsExA(const char *device, DEVMODEA *dm, void *hwnd, unsig
     } else if (device && !find(device)) {
         return BADPARAM;
     }
+    if (device && (flags & CDS_SET_PRIMARY)) snprintf(primary, sizeof primary, "%s", device);
     if (flags & CDS_NORESET) return SUCCESSFUL;
     for (s = 0; s < nstaged; s++)
         if ((d = find(staged[s].name))) merge(d, s);
     nstaged = 0;
     for (int i = 0; i < ndisplays; i++)
-        if ((displays[i].flags & ATTACHED) && displays[i].x == 0 && displays[i].y == 0) {
+        if ((displays[i].flags & ATTACHED) && !strcmp(displays[i].name, primary)) {
             for (int j = 0; j < ndisplays; j++) displays[j].flags &= ~PRIMARY;
             displays[i].flags |= PRIMARY;
             break;
         }
+    primary[0] = 0;
     save();
     return SUCCESSFUL;
 }
