@@ -740,7 +740,6 @@ Public Class Display_Settings
         ' PrimaryDisplayID is a position in m_Displays, which leaves out skipped devices.
         ' PrimaryDisplayRegistryID counts every device the system enumerates, skipped ones
         ' included, so the old primary's name is read from the system at that position.
-        Dim lResult As WinAPI.DisplaySetting_Results = WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL
         Dim lOldPrimary As New WinAPI.DISPLAY_DEVICE
         lOldPrimary.cb = Runtime.InteropServices.Marshal.SizeOf(lOldPrimary)
         WinAPI.EnumDisplayDevices(Nothing, Me.PrimaryDisplayRegistryID, lOldPrimary, Nothing)
@@ -749,6 +748,7 @@ Public Class Display_Settings
         End If
 
 
+        Dim lResult As WinAPI.DisplaySetting_Results = WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL
         For Each Disp As Display In Displays
             If Not Disp.Attached Then
                 Dim DispMode As New WinAPI.DEVMODE
