@@ -17,10 +17,10 @@ Module Module1
         Dim sGFX As String = ""
         Call GetGFX_Info(sGFX)
 
-        Dim lSDI As String = ""
-        Call GetSDI_Info(lSDI)
+        Dim sSDI As String = ""
+        Call GetSDI_Info(sSDI)
 
-        sGFX = sGFX & "_" & lSDI
+        sGFX = sGFX & "_" & sSDI
 
         Dim sOS As String = ""
         Call GetOS_Info(sOS)
@@ -66,7 +66,7 @@ Module Module1
 
     End Sub
 
-    Private Sub GetGFX_Info(ByRef sMB As String)
+    Private Sub GetGFX_Info(ByRef sGFX As String)
 
         Dim _Process As New Process()
         Dim _Info As New ProcessStartInfo("wmic.exe", "path win32_VideoController get name")
@@ -93,11 +93,11 @@ Module Module1
             _Result = "{}"
         End If
 
-        sMB = _Result
+        sGFX = _Result
 
     End Sub
 
-    Private Sub GetCPU_Info(ByRef sMB As String)
+    Private Sub GetCPU_Info(ByRef sCPU As String)
 
         Dim _Process As New Process()
         Dim _Info As New ProcessStartInfo("wmic.exe", "cpu get name")
@@ -124,7 +124,7 @@ Module Module1
             _Result = "{}"
         End If
 
-        sMB = _Result
+        sCPU = _Result
 
     End Sub
 
@@ -210,10 +210,10 @@ Module Module1
             ' This collection should contain all Win32_NetworkAdaptor objects.
             objs = query.Get()
 
-        Catch generatedExceptionName As System.Exception
+        Catch ex As System.Exception
 
             ' Catch unexpected exceptions and keep the error message.
-            strError = generatedExceptionName.Message 
+            strError = ex.Message 
 
             GetMACs = False
 
@@ -223,8 +223,7 @@ Module Module1
 
 
         ' Exit if error occured trying to retrieve network adaptor information.
-        If bError Then
-        Else
+        If Not bError Then
 
             Dim i As Integer
             Dim macs() As String = Nothing
@@ -237,10 +236,10 @@ Module Module1
                 ' and add to our running list.
                 If Not obj("MACAddress") Is Nothing Then
                     If Not obj("Description") Is Nothing Then
-                        Dim snak As String = obj("Description").ToString
+                        Dim sDescription As String = obj("Description").ToString
 
                         ' Do not include RAS MAC Addresses
-                        If Not snak.Trim.ToUpper.Contains("RAS") Then
+                        If Not sDescription.Trim.ToUpper.Contains("RAS") Then
                             ' Add the MAC to our running list.
                             ReDim Preserve macs(mcount)
 
@@ -257,9 +256,7 @@ Module Module1
             Next
 
             query.Dispose()
-            query = Nothing
             obj.Dispose()
-            obj = Nothing
 
 
             ' Strip non-numeric chars from Mac Addresses.
@@ -278,10 +275,6 @@ Module Module1
 
                 Next i
 
-
-                i = Nothing
-                mac = Nothing
-
                 returnMACs = macs
 
                 Return True
@@ -296,11 +289,11 @@ Module Module1
 
     End Function 
 
-    Private Sub UpdateDB(ByRef _MAC_Addreses() As String, sMB_Info As String, sOS_Info As String, sCPU_Info As String, sGFX_Info As String)
+    Private Sub UpdateDB(ByRef _MAC_Addresses() As String, sMB_Info As String, sOS_Info As String, sCPU_Info As String, sGFX_Info As String)
 
-          If Not _MAC_Addreses Is Nothing  Then
+          If Not _MAC_Addresses Is Nothing  Then
 
-            For Each sMAC as String In _MAC_Addreses
+            For Each sMAC as String In _MAC_Addresses
 
                 If Not String.IsNullOrEmpty(sMAC) Then
 
@@ -364,10 +357,6 @@ Module Module1
 
                         Console.WriteLine("request.GetRequestStream Exception")
 
-                        request = Nothing
-                        postData = Nothing
-                        byteArray = Nothing
-
                         isError = True
 
                     End Try
@@ -407,23 +396,15 @@ Module Module1
 
 
                         reader.Close()
-                        reader.Dispose()
-                        reader = Nothing
 
                         dataStream.Close()
                         response.Close()
-                        response = Nothing
-                        request = Nothing
 
                     Catch ex As Exception
 
                         Console.WriteLine("request.GetResponse() Exception")
 
                         dataStream.Close()
-
-                        request = Nothing
-                        postData = Nothing
-                        byteArray = Nothing
 
                     End Try
 
