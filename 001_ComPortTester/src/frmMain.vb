@@ -105,17 +105,12 @@ Public Class frmMain
 
         CompareResults(sData)
 
-        buff = Nothing
-        mID = 0
-        mBytes = 0
-
     End Sub
 
     Private Sub CompareResults(ByVal sResult As String)
         Dim idx As Short
         sResult = sResult.Trim()
 
-        idx = 0
         For idx = 0 To ComNames.Length - 1
             ' A port is marked passed when its digit appears anywhere in the received text,
             ' whichever port received it.
@@ -129,7 +124,6 @@ Public Class frmMain
         Dim idx As Short
         Dim sStringResult As String = ""
 
-        idx = 0
         For idx = 0 To ComNames.Length - 1
             sStringResult = sStringResult & ComNames(idx) & " = " & TestResults(idx).ToString & vbCrLf
         Next
