@@ -282,8 +282,6 @@ Public Class Display_Settings
             Me.ctrl_Attached.Checked = lDisp.Attached
             Me.ctrl_Attached.Enabled = (Not lDisp.Primary)
         End If
-
-        lDisp = Nothing
     End Sub
 
     Public Event DebugMSG(ByVal Message As String)
@@ -412,25 +410,25 @@ Public Class Display_Settings
 
         Dim lDispList As New List(Of Display)
 
-        Dim DISPLAY_DEVICEA As New WinAPI.DISPLAY_DEVICE
-        DISPLAY_DEVICEA.cb = Runtime.InteropServices.Marshal.SizeOf(DISPLAY_DEVICEA)
+        Dim AdapterDevice As New WinAPI.DISPLAY_DEVICE
+        AdapterDevice.cb = Runtime.InteropServices.Marshal.SizeOf(AdapterDevice)
 
         Dim currentMonitor As Integer = 0
 
-        While WinAPI.EnumDisplayDevices(Nothing, currentMonitor, DISPLAY_DEVICEA, Nothing) = True
+        While WinAPI.EnumDisplayDevices(Nothing, currentMonitor, AdapterDevice, Nothing) = True
 
             ' This is an equality test, not a bit test. A device is skipped as a mirror only when
             ' the mirroring flag is its only state flag. Names containing "DISPLAYV" are always
             ' skipped.
-            If Not (DISPLAY_DEVICEA.StateFlags = WinAPI.Display_Device_Stateflags.DISPLAY_DEVICE_MIRRORING_DRIVER) And Not DISPLAY_DEVICEA.DeviceName.ToUpper.Contains("DISPLAYV") Then
+            If Not (AdapterDevice.StateFlags = WinAPI.Display_Device_Stateflags.DISPLAY_DEVICE_MIRRORING_DRIVER) And Not AdapterDevice.DeviceName.ToUpper.Contains("DISPLAYV") Then
                 Dim MonitorDevice As New WinAPI.DISPLAY_DEVICE
                 MonitorDevice.cb = Runtime.InteropServices.Marshal.SizeOf(MonitorDevice)
 
                 ' Passing the adapter name with index 0 returns the first monitor on that adapter.
                 ' Only that monitor is paired with the adapter.
-                WinAPI.EnumDisplayDevices(DISPLAY_DEVICEA.DeviceName, 0, MonitorDevice, Nothing)
+                WinAPI.EnumDisplayDevices(AdapterDevice.DeviceName, 0, MonitorDevice, Nothing)
 
-                Dim lDisp As New Display(DISPLAY_DEVICEA, MonitorDevice)
+                Dim lDisp As New Display(AdapterDevice, MonitorDevice)
                 lDispList.Add(lDisp)
 
                 AddHandler lDisp.AttachedChanged, AddressOf Disp_AttachedChanged
@@ -458,20 +456,20 @@ Public Class Display_Settings
     ''' 1280, 1920 and 1024 with primary index 1 give x = -1280, 0 and 1920.
     ''' </summary>
     Private Sub PositionDisplays()
-        Dim panedis As Integer = 0
+        Dim lPositionX As Integer = 0
 
         Dim PrimaryID As Integer = Me.PrimaryDisplayID
         For i As Integer = PrimaryID - 1 To 0 Step -1
 
-            panedis -= Me.m_Displays(i).Size.Width
-            Me.m_Displays(i).Location = New Drawing.Point(panedis, Me.m_Displays(i).Location.Y)
+            lPositionX -= Me.m_Displays(i).Size.Width
+            Me.m_Displays(i).Location = New Drawing.Point(lPositionX, Me.m_Displays(i).Location.Y)
         Next
 
-        panedis = 0
+        lPositionX = 0
         For i As Integer = PrimaryID To Me.m_Displays.Length - 1
 
-            Me.m_Displays(i).Location = New Drawing.Point(panedis, Me.m_Displays(i).Location.Y)
-            panedis += Me.m_Displays(i).Size.Width
+            Me.m_Displays(i).Location = New Drawing.Point(lPositionX, Me.m_Displays(i).Location.Y)
+            lPositionX += Me.m_Displays(i).Size.Width
         Next
     End Sub
 
@@ -586,8 +584,7 @@ Public Class Display_Settings
     End Sub
 
     Public Sub ctrl_DisplaySelect_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim lCBX As Windows.Forms.ComboBox = DirectCast(sender, Windows.Forms.ComboBox)
-        Me.SelectedIndex = lCBX.SelectedIndex
+        Me.SelectedIndex = DirectCast(sender, Windows.Forms.ComboBox).SelectedIndex
     End Sub
 
     Public Sub ctrl_Size_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -755,8 +752,8 @@ Public Class Display_Settings
                 ' DEVMODE holds 32-character device and form names, so both strings must be 32
                 ' characters long for the marshalled layout. dmSize must be the marshalled size of
                 ' the structure.
-                DispMode.dmDeviceName = New [String](New [Char](31) {})
-                DispMode.dmFormName = New [String](New [Char](31) {})
+                DispMode.dmDeviceName = New String(New Char(31) {})
+                DispMode.dmFormName = New String(New Char(31) {})
                 DispMode.dmSize = CType(Runtime.InteropServices.Marshal.SizeOf(DispMode), Short)
 
                 ' Zero width and height with a position tells Windows to detach this device from
@@ -768,13 +765,13 @@ Public Class Display_Settings
                 DispMode.dmPosition.x = 0
                 DispMode.dmPosition.y = 0
 
-                Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Disp.DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_UPDATEREGISTRY Or WinAPI.DeviceFlags.CDS_NORESET, 0)
-                If Not result = 0 Then lResult = CType(result, WinAPI.DisplaySetting_Results)
-                RaiseEvent DebugMSG(" -UpdateSettings \ NotAttached \ Device= " & Disp.DeviceName.ToString & " " & CType(result, WinAPI.DisplaySetting_Results).ToString)
+                Dim result As WinAPI.DisplaySetting_Results = WinAPI.ChangeDisplaySettingsEx(Disp.DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_UPDATEREGISTRY Or WinAPI.DeviceFlags.CDS_NORESET, 0)
+                If Not result = WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL Then lResult = result
+                RaiseEvent DebugMSG(" -UpdateSettings \ NotAttached \ Device= " & Disp.DeviceName & " " & result.ToString)
             Else
                 Dim DispMode As New WinAPI.DEVMODE
-                DispMode.dmDeviceName = New [String](New [Char](31) {})
-                DispMode.dmFormName = New [String](New [Char](31) {})
+                DispMode.dmDeviceName = New String(New Char(31) {})
+                DispMode.dmFormName = New String(New Char(31) {})
                 DispMode.dmSize = CType(Runtime.InteropServices.Marshal.SizeOf(DispMode), Short)
 
                 DispMode.dmFields = WinAPI.DEVMODE_Flags.DM_POSITION Or WinAPI.DEVMODE_Flags.DM_PELSWIDTH Or WinAPI.DEVMODE_Flags.DM_PELSHEIGHT Or WinAPI.DEVMODE_Flags.DM_BITSPERPEL Or WinAPI.DEVMODE_Flags.DM_DISPLAYFLAGS Or WinAPI.DEVMODE_Flags.DM_DISPLAYFREQUENCY
@@ -787,9 +784,9 @@ Public Class Display_Settings
                 DispMode.dmDisplayFrequency = CType(Disp.Frequency, UInt32)
 
                 ' Only the display flagged primary is staged with CDS_SET_PRIMARY.
-                Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Disp.DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_NORESET Or WinAPI.DeviceFlags.CDS_UPDATEREGISTRY Or If(Disp.Primary, WinAPI.DeviceFlags.CDS_SET_PRIMARY, 0), 0)
-                If Not result = 0 Then lResult = CType(result, WinAPI.DisplaySetting_Results)
-                RaiseEvent DebugMSG(" -UpdateSettings \ Attached \ Device= " & Disp.DeviceName & " " & CType(result, WinAPI.DisplaySetting_Results).ToString)
+                Dim result As WinAPI.DisplaySetting_Results = WinAPI.ChangeDisplaySettingsEx(Disp.DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_NORESET Or WinAPI.DeviceFlags.CDS_UPDATEREGISTRY Or If(Disp.Primary, WinAPI.DeviceFlags.CDS_SET_PRIMARY, 0), 0)
+                If Not result = WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL Then lResult = result
+                RaiseEvent DebugMSG(" -UpdateSettings \ Attached \ Device= " & Disp.DeviceName & " " & result.ToString)
             End If
         Next
 
@@ -807,16 +804,16 @@ Public Class Display_Settings
         ' Devices are visited from last to first.
         For i As Integer = Displays.Length - 1 To 0 Step -1
             Dim DispMode As New WinAPI.DEVMODE
-            DispMode.dmDeviceName = New [String](New [Char](31) {})
-            DispMode.dmFormName = New [String](New [Char](31) {})
+            DispMode.dmDeviceName = New String(New Char(31) {})
+            DispMode.dmFormName = New String(New Char(31) {})
             DispMode.dmSize = CType(Runtime.InteropServices.Marshal.SizeOf(DispMode), Short)
 
-            Dim result As Integer = WinAPI.ChangeDisplaySettingsEx(Displays(i).DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_UPDATEREGISTRY, 0)
-            If Not result = 0 Then lResult = CType(result, WinAPI.DisplaySetting_Results)
+            Dim result As WinAPI.DisplaySetting_Results = WinAPI.ChangeDisplaySettingsEx(Displays(i).DeviceName, DispMode, 0, WinAPI.DeviceFlags.CDS_UPDATEREGISTRY, 0)
+            If Not result = WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL Then lResult = result
 
-            Dim outmsg As String = CType(result, WinAPI.DisplaySetting_Results).ToString & vbNewLine
+            Dim outmsg As String = result.ToString & vbNewLine
             WinAPI.OutputDebugString(outmsg)
-            RaiseEvent DebugMSG(" -UpdateSettings \ Other \ Device= " & Displays(i).DeviceName.ToString & " " & CType(result, WinAPI.DisplaySetting_Results).ToString)
+            RaiseEvent DebugMSG(" -UpdateSettings \ Other \ Device= " & Displays(i).DeviceName & " " & result.ToString)
         Next
 
         ' Enumerates again so the arrays reflect what Windows applied. The selection goes back to
@@ -887,8 +884,8 @@ Public Class Display_Settings
     Public Function NewDevMode() As WinAPI.DEVMODE
         Dim lDevmode As New WinAPI.DEVMODE
 
-        lDevmode.dmDeviceName = New [String](New [Char](31) {})
-        lDevmode.dmFormName = New [String](New [Char](31) {})
+        lDevmode.dmDeviceName = New String(New Char(31) {})
+        lDevmode.dmFormName = New String(New Char(31) {})
 
         lDevmode.dmSize = CType(Runtime.InteropServices.Marshal.SizeOf(lDevmode), Short)
         Return lDevmode
