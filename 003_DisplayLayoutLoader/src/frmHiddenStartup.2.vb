@@ -121,7 +121,6 @@ Public Class frmHiddenStartup
             Dim disps() As Display
             Using sw As New IO.StreamReader(sSettingPath)
                 disps = DirectCast(xmlSerial.Deserialize(sw), Display())
-                sw.Dispose()
             End Using
             GC.Collect()
             eResult = globDisplayControl.UpdateSettings(disps)

@@ -28,18 +28,18 @@ Public Class frmHiddenStartup
         If modGetCurrentDisplays() = True Then
             lstMsg.Items.Add("modGetCurrentDisplays=TRUE")
 
-            Dim iScreenCount As Integer = (globConnectedDisplays.Length)
+            Dim iScreenCount As Integer = globConnectedDisplays.Length
 
             lstMsg.Items.Add("globConnectedDisplays.Length=" & globConnectedDisplays.Length.ToString)
 
             If iScreenCount > 0 Then
 
                 lstMsg.Items.Add("DIM " & (iScreenCount - 1).ToString)
-                Dim childforms((iScreenCount - 1)) As frmSetPrimary
+                Dim childforms(iScreenCount - 1) As frmSetPrimary
                 Dim sPrimaryScreen As String = ""
                 ' The first display flagged Primary wins. If none is flagged, children receive an
                 ' empty name.
-                For m = 0 To (iScreenCount - 1)
+                For m = 0 To iScreenCount - 1
                     If globConnectedDisplays(m).Primary Then
                         sPrimaryScreen = globConnectedDisplays(m).DeviceName.Trim
                         lstMsg.Items.Add("Primary Screen Name = [" & sPrimaryScreen & "]")
@@ -47,7 +47,7 @@ Public Class frmHiddenStartup
                     End If
                 Next
 
-                For x = 0 To (iScreenCount - 1)
+                For x = 0 To iScreenCount - 1
                     lstMsg.Items.Add("Working with screen index = " & x)
                     If childforms(x) Is Nothing Then
                         lstMsg.Items.Add("childforms(" & x & ") NEW form")
@@ -124,15 +124,11 @@ Public Class frmHiddenStartup
         Try
             Using srMonitor As New System.IO.StreamReader(sSettingPath)
                 sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
-
-                srMonitor.Close()
-                srMonitor.Dispose()
             End Using
             GC.Collect()
 
             Dim sRet As Display_Settings.WinAPI.DisplaySetting_Results
             sRet = globDisplayControl.UpdateSettings(sDisplay)
-            sDisplay = Nothing
 
             If sRet = Display_Settings.WinAPI.DisplaySetting_Results.DISP_CHANGE_SUCCESSFUL Then
                 Return True

@@ -6,7 +6,7 @@ Public Class frmMain
     Dim _SPath As String = Application.StartupPath & "\MonitorLayout.xml"
     Private bFirstRun As Boolean = True
     Private HasPrimaryChanged() As Boolean
-    Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         lst("Application Started.")
         If System.IO.File.Exists(_SPath) Then
             ' A 10 ms interval makes the first check run almost as soon as the form loads; the
@@ -182,7 +182,7 @@ Public Class frmMain
         lstStatus.Width = Me.Width
     End Sub
 
-    Private Sub frmMain_ResizeEnd(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
+    Private Sub frmMain_HideWhenMinimized(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
         ' Minimizing hides the window. Double-clicking the tray icon brings it back.
         If Me.WindowState = FormWindowState.Minimized Then
             Me.Hide()

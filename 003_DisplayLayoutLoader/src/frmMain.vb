@@ -14,7 +14,7 @@ Public Class frmMain
     Dim bFirstRun As Boolean = True
     Dim HasPrimaryChanged() As Boolean
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         lst("Application Started.")
         If System.IO.File.Exists(_SPath) Then
             ' A 10 ms interval makes the first tick fire almost immediately. The tick then raises
@@ -50,7 +50,6 @@ Public Class frmMain
                     xs.Serialize(XmlWriter, sDisplay)
 
                     XmlWriter.Flush()
-                    XmlWriter.Close()
                 End Using
 
             End If
@@ -68,9 +67,6 @@ Public Class frmMain
         Try
             Using srMonitor As New System.IO.StreamReader(sXMLPath)
                 sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
-
-                srMonitor.Close()
-                srMonitor.Dispose()
             End Using
         Catch ex As Exception
             lst("De-Serialization of Class: " & ex.Message)
@@ -154,9 +150,6 @@ Public Class frmMain
         Try
             Using srMonitor As New System.IO.StreamReader(sXMLPath)
                 sDisplay = CType(xs.Deserialize(srMonitor), Display_Settings.Display())
-
-                srMonitor.Close()
-                srMonitor.Dispose()
             End Using
 
             Dim sRet As Display_Settings.WinAPI.DisplaySetting_Results
@@ -233,7 +226,7 @@ Public Class frmMain
         lstStatus.Width = Me.Width
     End Sub
 
-    Private Sub frmMain_ResizeEnd(sender As Object, e As EventArgs) Handles MyBase.Resize
+    Private Sub frmMain_HideWhenMinimized(sender As Object, e As EventArgs) Handles MyBase.Resize
         ' Minimizing hides the window. The tray icon's double-click brings it back.
         If Me.WindowState = FormWindowState.Minimized Then
             Me.Hide()

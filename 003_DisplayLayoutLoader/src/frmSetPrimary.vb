@@ -37,10 +37,10 @@ Public Class frmSetPrimary
                 ' Device names are matched trimmed and case-insensitive.
                 If globConnectedDisplays(i).DeviceName.Trim().ToUpper() = Me._myDeviceName.Trim().ToUpper() Then
                     'Set the screen accordingly...
-                    frmHiddenStartup.Add2List("Set display, " + Me._myDeviceName.ToString() + " to loc(0,0)")
+                    frmHiddenStartup.Add2List("Set display, " + Me._myDeviceName + " to loc(0,0)")
                     ' The chosen display is placed at the origin and flagged primary.
                     globConnectedDisplays(i).m_Location = New Point(0, 0)
-                    frmHiddenStartup.Add2List("Set display, " + Me._myDeviceName.ToString() + " to Primary TRUE")
+                    frmHiddenStartup.Add2List("Set display, " + Me._myDeviceName + " to Primary TRUE")
                     globConnectedDisplays(i).m_Primary = True
                 Else
                     frmHiddenStartup.Add2List("Set display, " + i.ToString() + " to loc(" + iNextX.ToString() + ",0)")
@@ -102,7 +102,6 @@ Public Class frmSetPrimary
                     myTextWriter.Formatting = Xml.Formatting.Indented
                     mySerializer.Serialize(myTextWriter, myDisplayArray)
                     myTextWriter.Flush()
-                    myTextWriter.Close()
                 End Using
             End If
         End If
@@ -132,14 +131,13 @@ Public Class frmSetPrimary
                 Dim myLoc As Integer = CInt(myWidth / 2)
                 myLoc = myLoc - CInt(gbox_MonitorControls.Width / 2)
                 Dim y As Integer = 0
-                Dim x As Double = 0
-                x = 0.33
-                y = CInt(myHeight * x) - CInt(gbox_MonitorControls.Height / 2)
+                Dim myHeightFraction As Double = 0.33
+                y = CInt(myHeight * myHeightFraction) - CInt(gbox_MonitorControls.Height / 2)
                 gbox_MonitorControls.Location = New Point(myLoc, y)
 
-                x = 0.66
+                myHeightFraction = 0.66
                 ' Same form: 396 - 70 = 326, plus 10 gives 336.
-                y = CInt(myHeight * x) - CInt(btnRunLaunchpad.Height / 2)
+                y = CInt(myHeight * myHeightFraction) - CInt(btnRunLaunchpad.Height / 2)
                 btnRunLaunchpad.Location = New Point(myLoc, y + 10)
 
                 myLoc = CInt(myWidth / 2)
